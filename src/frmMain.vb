@@ -306,6 +306,7 @@ Public Class frmMain
     End Function
 
     Private Sub UnzipFile(ByVal ar As IAsyncResult)
+        If InvokeRequired Then Invoke(New AsyncCallback(AddressOf UnzipFile), ar) : Exit Sub
         Dim baData() As Byte
         baData = addDownloadBinary.EndInvoke(ar)
 
