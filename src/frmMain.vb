@@ -148,6 +148,7 @@ Public Class frmMain
     End Sub
 
     Private Sub ParseUnconfirmedPage(ByVal ar As IAsyncResult)
+        If InvokeRequired Then Invoke(New AsyncCallback(AddressOf ParseUnconfirmedPage), ar) : Exit Sub
         Dim strPage As String
         strPage = addDownloadPage.EndInvoke(ar)
 
@@ -378,15 +379,17 @@ Public Class frmMain
         Dim arrBuffer() As Byte
         arrBuffer = New Byte(2047) {}
 
-        Do
-            Dim cb As Integer
-            cb = istZipStream.Read(arrBuffer, 0, 2048)
-            If cb = 0 Then Exit Do
+        Try
+            Do
+                Dim cb As Integer
+                cb = istZipStream.Read(arrBuffer, 0, 2048)
+                If cb = 0 Then Exit Do
 
-            fsFile.Write(arrBuffer, 0, cb)
-        Loop
-
-        fsFile.Close()
+                fsFile.Write(arrBuffer, 0, cb)
+            Loop
+        Finally
+            fsFile.Close()
+        End Try
         fsFile = Nothing
         istZipStream = Nothing
         arrBuffer = Nothing
@@ -433,6 +436,7 @@ Public Class frmMain
     End Sub
 
     Private Sub CompleteConfirm(ByVal ar As IAsyncResult)
+        If InvokeRequired Then Invoke(New AsyncCallback(AddressOf CompleteConfirm), ar) : Exit Sub
         Dim strResponse As String
         strResponse = addDownloadPage.EndInvoke(ar)
 
@@ -456,7 +460,7 @@ Public Class frmMain
     Private Sub frmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim wpProxy As WebProxy
         wpProxy = New WebProxy()
-        WebProxy.GetDefaultProxy()
+        wpProxy = WebProxy.GetDefaultProxy()
         GlobalProxySelection.Select = wpProxy
         wpProxy = Nothing
 

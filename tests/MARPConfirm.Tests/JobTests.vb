@@ -5,6 +5,7 @@
 Public Class JobTests
 
     Private Shared strMameDir As String = Path.Combine(Path.GetTempPath(), "MARPConfirm.Tests.mame")
+    Private blnOffThread As Boolean = False
 
     Shared Sub New()
         'Mono's file dialog opens at the desktop folder when the folder it last showed is gone
@@ -47,6 +48,7 @@ Public Class JobTests
 
         Dim frmMainForm As New frmMain()
         tmrAnswer.Dispose()
+        AddHandler frmMainForm.staBar.TextChanged, Sub() blnOffThread = blnOffThread OrElse frmMainForm.InvokeRequired
         frmMainForm.Show()
         Return frmMainForm
     End Function
@@ -60,7 +62,8 @@ Public Class JobTests
         Return Nothing
     End Function
 
-    'Lets the form work until its status reads Ready; says whether a message box was shown and closed
+    'Lets the form work until its status reads Ready, changed on the form's thread alone; says whether
+    'a message box was shown and closed
     Private Function WaitReady(ByVal frmMainForm As frmMain) As Boolean
         Dim blnMessage As Boolean = False
         Dim dtLimit As Date = Now.AddSeconds(30)
@@ -77,6 +80,7 @@ Public Class JobTests
             Thread.Sleep(20)
         Loop
 
+        Assert.False(blnOffThread)
         Return blnMessage
     End Function
 
@@ -88,7 +92,12 @@ Public Class JobTests
 
     <Fact>
     Public Sub StartOpensMainWindowAndVersionEnablesGetList()
+        'The machine's proxy, which Mono reads from http_proxy, stays the one the downloads use
+        Dim strSystemProxy As String = Environment.GetEnvironmentVariable("http_proxy")
+        Environment.SetEnvironmentVariable("http_proxy", "http://127.0.0.1:3128/")
         Dim frmMainForm As frmMain = StartMain("bob", "pacrat")
+        Environment.SetEnvironmentVariable("http_proxy", strSystemProxy)
+        Assert.Equal("http://127.0.0.1:3128/", Net.WebRequest.DefaultWebProxy.GetProxy(New Uri("http://marp.retrogames.com/")).ToString())
 
         Assert.Equal("MARP Confirm Automation", frmMainForm.Text)
         Assert.Equal("FS 0", frmMainForm.cboFS.Text)
