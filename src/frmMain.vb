@@ -459,7 +459,6 @@ Public Class frmMain
 
     Private Sub frmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim wpProxy As WebProxy
-        wpProxy = New WebProxy()
         wpProxy = WebProxy.GetDefaultProxy()
         GlobalProxySelection.Select = wpProxy
         wpProxy = Nothing
