@@ -185,7 +185,7 @@ Public Class frmMain
             If intEndPos = 0 Then Exit Do
 
             'Parse confirm URL and scores
-            Dim strConfirmURL As Object
+            Dim strConfirmURL As String
             strConfirmURL = "http://marp.retrogames.com/" & Mid(strPage, intPos, intEndPos - intPos)
 
             'Find score
